@@ -67,6 +67,22 @@ Private Enum KeyModifiers
         Public actionPattern As String
     End Structure
 
+    ''' <summary>
+    ''' The last id given out; each registered hotkey takes the next one.
+    ''' </summary>
+    Private lastHotKeyId As Integer
+
+    ''' <summary>
+    ''' Registers key with modifier under an id of its own, and gives back that id and the LParam
+    ''' that the key's WM_HOTKEY carries: the key in the high word, the modifiers in the low word.
+    ''' </summary>
+    Private Sub RegisterHotKey(ByVal hWnd As IntPtr, ByVal key As Keys, ByVal modifier As KeyModifiers, _
+            ByRef id As Integer, ByRef lParam As IntPtr)
+        lastHotKeyId += 1
+        id = lastHotKeyId
+        RegisterHotKey(hWnd, id, modifier, key)
+        lParam = New IntPtr((key << 16) Or modifier)
+    End Sub
 
 #End Region
 
