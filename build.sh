@@ -1,0 +1,7 @@
+#!/bin/sh
+# Builds YBKO and its stand-ins (stubs/) into out/; "./build.sh test" then runs the tests.
+set -e
+cd "$(dirname "$0")"
+dotnet build src -o out
+gcc -shared -fPIC -Wall -o out/libuser32.so stubs/user32.c -lX11 -lpthread
+if [ "$1" = test ]; then dotnet test tests; fi
