@@ -1,0 +1,74 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' YBKO started as the README does (start.sh, after build.sh) on an Xvfb display of its own,
+''' driven with xdotool as a user's keys and mouse would.
+''' </summary>
+Public NotInheritable Class Ybko
+    Implements IDisposable
+
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../.."))
+    Private ReadOnly display As String
+    Private ReadOnly xvfb As Process
+    Public ReadOnly Program As Process
+
+    Public Sub New()
+        Dim n As Integer = 50
+        While File.Exists("/tmp/.X" & n & "-lock")
+            n += 1
+        End While
+        display = ":" & n
+        xvfb = Process.Start("Xvfb", display & " -screen 0 1024x768x24")
+        Assert.True(WaitFor(Function() File.Exists("/tmp/.X11-unix/X" & n)), "Xvfb did not start")
+        Dim start As New ProcessStartInfo(Path.Combine(Root, "start.sh"))
+        start.Environment("DISPLAY") = display
+        Program = Process.Start(start)
+        Assert.NotNull(Find("^YBKO$"))
+    End Sub
+
+    Public Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 15) As Boolean
+        Dim deadline As Date = Date.Now.AddSeconds(seconds)
+        Do
+            If condition() Then Return True
+            Threading.Thread.Sleep(200)
+        Loop While Date.Now < deadline
+        Return condition()
+    End Function
+
+    ''' <summary>Runs xdotool with these arguments and returns what it prints.</summary>
+    Public Function Xdotool(ByVal ParamArray args() As String) As String
+        Dim info As New ProcessStartInfo("xdotool") With {.RedirectStandardOutput = True}
+        For Each arg As String In args
+            info.ArgumentList.Add(arg)
+        Next
+        info.Environment("DISPLAY") = display
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd().Trim()
+            p.WaitForExit()
+            Return output
+        End Using
+    End Function
+
+    ''' <summary>The first shown window whose title matches, once it appears; Nothing if none does.</summary>
+    Public Function Find(ByVal title As String, Optional ByVal seconds As Integer = 15) As String
+        Dim window As String = ""
+        WaitFor(Function()
+                    window = Xdotool("search", "--onlyvisible", "--name", title).Split(ControlChars.Lf)(0)
+                    Return window <> ""
+                End Function, seconds)
+        Return If(window = "", Nothing, window)
+    End Function
+
+    ''' <summary>Puts the window in front, then presses the keys (xdotool's names).</summary>
+    Public Sub Press(ByVal window As String, ByVal keys As String)
+        Xdotool("windowfocus", "--sync", window)
+        Xdotool("key", keys)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Program.HasExited Then Program.Kill(True)
+        xvfb.Kill()
+        xvfb.WaitForExit()
+    End Sub
+
+End Class
