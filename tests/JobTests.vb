@@ -1,13 +1,13 @@
 Public Class JobTests
 
+    ''' <summary>The topic that start.sh opens the IE stand-in at (message 1).</summary>
+    Private Const Topic As String = "http://messages.yahoo.co.jp/bbs?.mm=GN&board=1834578&tid=ybko&sid=1834578"
+
     <Fact>
     Public Sub HotkeyReachesTheProgramAndWithNoIeInFrontShowsTheMessageThatAKeyCloses()
         Using ybko As New Ybko()
             ybko.Press(ybko.Find("^YBKO$"), "ctrl+Right")
-            Dim message As String = ybko.Find("^YBKO message$")
-            Assert.NotNull(message)
-            ybko.Xdotool("key", "a")
-            Assert.True(Ybko.WaitFor(Function() ybko.Find("^YBKO message$", 0) Is Nothing))
+            ybko.CloseMessage()
         End Using
     End Sub
 
@@ -16,6 +16,38 @@ Public Class JobTests
         Using ybko As New Ybko()
             ybko.Xdotool("mousemove", "--window", ybko.Find("^YBKO$"), "68", "25", "click", "1")
             Assert.True(ybko.Program.WaitForExit(15000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LinkHotkeysMoveIeWhereTheirLinkLeads()
+        Dim steps(,) As String = {
+            {"ctrl+Right", "&mid=2"}, {"ctrl+Right", "&mid=3"}, {"ctrl+Left", "&mid=2"}, {"ctrl+Down", "&mid=1"},
+            {"F1", "&action=m&mid=1"}, {"F2", "&action=e&mid=1"}, {"F3", "&action=t&mid=1"},
+            {"ctrl+Return", "&action=r&mid=1"}, {"ctrl+BackSpace", "&mid=1"},
+            {"ctrl+shift+Return", "&action=p&mid=1"}, {"ctrl+BackSpace", "&mid=1"},
+            {"ctrl+space", "&action=l"}, {"ctrl+Right", "&action=l&start=60"}, {"ctrl+Left", "&action=l&start=100"}}
+        Using ybko As New Ybko()
+            For i As Integer = 0 To steps.GetUpperBound(0)
+                ybko.Press(ybko.Ie(), steps(i, 0))
+                Dim expected As String = Topic & steps(i, 1)
+                Assert.True(Ybko.WaitFor(Function() ybko.Url() = expected), steps(i, 0) & " gave " & ybko.Url())
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HotkeyThatCannotActShowsTheMessageAndIeStays()
+        Using ybko As New Ybko()
+            ' Message 1 has no 前のメッセージ.
+            ybko.Press(ybko.Ie(), "ctrl+Left")
+            ybko.CloseMessage()
+            Assert.Equal(Topic & "&mid=1", ybko.Url())
+
+            ybko.Xdotool("set_window", "--name", "http://www.yahoo.co.jp/", ybko.Ie())
+            ybko.Press(ybko.Ie(), "ctrl+Right")
+            ybko.CloseMessage()
+            Assert.Equal("http://www.yahoo.co.jp/", ybko.Url())
         End Using
     End Sub
 

@@ -22,6 +22,7 @@ Public NotInheritable Class Ybko
         Assert.True(WaitFor(Function() File.Exists("/tmp/.X11-unix/X" & n)), "Xvfb did not start")
         Dim start As New ProcessStartInfo(Path.Combine(Root, "start.sh"))
         start.Environment("DISPLAY") = display
+        start.Environment("BOARD_PORT") = (8400 + n).ToString()
         Program = Process.Start(start)
         Assert.NotNull(Find("^YBKO$"))
     End Sub
@@ -63,6 +64,27 @@ Public NotInheritable Class Ybko
     Public Sub Press(ByVal window As String, ByVal keys As String)
         Xdotool("windowfocus", "--sync", window)
         Xdotool("key", keys)
+    End Sub
+
+    ''' <summary>The IE stand-in window that start.sh opened.</summary>
+    Public Function Ie() As String
+        Return Xdotool("search", "--class", "IEFrame")
+    End Function
+
+    ''' <summary>The IE stand-in's location: its title.</summary>
+    Public Function Url() As String
+        Return Xdotool("getwindowname", Ie())
+    End Function
+
+    ''' <summary>
+    ''' Asserts that the message window is up, then closes it with a key. With no window manager
+    ''' here, it takes the keyboard by itself only from YBKO's own window, so it is put in front.
+    ''' </summary>
+    Public Sub CloseMessage()
+        Dim message As String = Find("^YBKO message$")
+        Assert.NotNull(message)
+        Press(message, "Escape")
+        Assert.True(WaitFor(Function() Find("^YBKO message$", 0) Is Nothing))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
