@@ -51,4 +51,41 @@ Public Class JobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NewestHotkeyOpensTheNewestMessage()
+        Using ybko As New Ybko()
+            ybko.Press(ybko.Ie(), "ctrl+Up")
+            Assert.True(Ybko.WaitFor(Function() ybko.Url() = Topic & "&mid=100"), ybko.Url())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NumberHotkeyOpensThatMessageOnlyIfItExists()
+        Using ybko As New Ybko()
+            ybko.Press(ybko.Ie(), "ctrl+Insert")
+            Dim dialog As String = ybko.Find("^記事Noを入力$")
+            Assert.NotNull(dialog)
+            ybko.Press(ybko.Ie(), "ctrl+Insert")
+            Threading.Thread.Sleep(1000)
+            Assert.Equal(1, ybko.Count("記事Noを入力"))
+
+            ' Non-numeric text leaves the dialog open; キャンセル closes it and IE stays.
+            ybko.Press(dialog, "x", "Return")
+            Threading.Thread.Sleep(1000)
+            Assert.Equal(1, ybko.Count("記事Noを入力"))
+            ybko.Press(dialog, "Escape")
+            Assert.True(Ybko.WaitFor(Function() ybko.Count("記事Noを入力") = 0))
+            Assert.Equal(Topic & "&mid=1", ybko.Url())
+
+            ybko.Press(ybko.Ie(), "ctrl+Insert")
+            ybko.Press(ybko.Find("^記事Noを入力$"), "1", "0", "1", "Return")
+            ybko.CloseMessage()
+            Assert.Equal(Topic & "&mid=1", ybko.Url())
+
+            ybko.Press(ybko.Ie(), "ctrl+Insert")
+            ybko.Press(ybko.Find("^記事Noを入力$"), "4", "2", "Return")
+            Assert.True(Ybko.WaitFor(Function() ybko.Url() = Topic & "&action=m&mid=42"), ybko.Url())
+        End Using
+    End Sub
+
 End Class

@@ -50,20 +50,29 @@ Public NotInheritable Class Ybko
         End Using
     End Function
 
-    ''' <summary>The first shown window whose title matches, once it appears; Nothing if none does.</summary>
+    ''' <summary>
+    ''' The first shown window whose title matches, once it appears; Nothing if none does. Titles
+    ''' are read with getwindowname, since search --name misreads Mono's Japanese titles.
+    ''' </summary>
     Public Function Find(ByVal title As String, Optional ByVal seconds As Integer = 15) As String
-        Dim window As String = ""
+        Dim window As String = Nothing
         WaitFor(Function()
-                    window = Xdotool("search", "--onlyvisible", "--name", title).Split(ControlChars.Lf)(0)
-                    Return window <> ""
+                    window = Xdotool("search", "--onlyvisible", "--name", "").Split(ControlChars.Lf).FirstOrDefault(
+                        Function(w) w <> "" AndAlso Text.RegularExpressions.Regex.IsMatch(Xdotool("getwindowname", w), title))
+                    Return window IsNot Nothing
                 End Function, seconds)
-        Return If(window = "", Nothing, window)
+        Return window
+    End Function
+
+    ''' <summary>How many shown windows have this title.</summary>
+    Public Function Count(ByVal title As String) As Integer
+        Return Xdotool("search", "--onlyvisible", "--name", "").Split(ControlChars.Lf).Count(Function(w) w <> "" AndAlso Xdotool("getwindowname", w) = title)
     End Function
 
     ''' <summary>Puts the window in front, then presses the keys (xdotool's names).</summary>
-    Public Sub Press(ByVal window As String, ByVal keys As String)
+    Public Sub Press(ByVal window As String, ByVal ParamArray keys() As String)
         Xdotool("windowfocus", "--sync", window)
-        Xdotool("key", keys)
+        Xdotool({"key"}.Concat(keys).ToArray())
     End Sub
 
     ''' <summary>The IE stand-in window that start.sh opened.</summary>
