@@ -67,14 +67,14 @@ Public Class JobTests
             Assert.NotNull(dialog)
             ybko.Press(ybko.Ie(), "ctrl+Insert")
             Threading.Thread.Sleep(1000)
-            Assert.Equal(1, ybko.Count("記事Noを入力"))
+            Assert.Equal(1, ybko.Count("^記事Noを入力$"))
 
             ' Non-numeric text leaves the dialog open; キャンセル closes it and IE stays.
             ybko.Press(dialog, "x", "Return")
             Threading.Thread.Sleep(1000)
-            Assert.Equal(1, ybko.Count("記事Noを入力"))
+            Assert.Equal(1, ybko.Count("^記事Noを入力$"))
             ybko.Press(dialog, "Escape")
-            Assert.True(Ybko.WaitFor(Function() ybko.Count("記事Noを入力") = 0))
+            Assert.True(Ybko.WaitFor(Function() ybko.Count("^記事Noを入力$") = 0))
             Assert.Equal(Topic & "&mid=1", ybko.Url())
 
             ybko.Press(ybko.Ie(), "ctrl+Insert")

@@ -51,22 +51,27 @@ Public NotInheritable Class Ybko
     End Function
 
     ''' <summary>
-    ''' The first shown window whose title matches, once it appears; Nothing if none does. Titles
-    ''' are read with getwindowname, since search --name misreads Mono's Japanese titles.
+    ''' The shown windows and their titles, read with getwindowname, since search --name misreads
+    ''' Mono's Japanese titles.
     ''' </summary>
+    Private Function Shown() As IEnumerable(Of (Window As String, Title As String))
+        Return Xdotool("search", "--onlyvisible", "--name", "").Split(ControlChars.Lf).Where(Function(w) w <> "").
+            Select(Function(w) (w, Xdotool("getwindowname", w)))
+    End Function
+
+    ''' <summary>The first shown window whose title matches, once it appears; Nothing if none does.</summary>
     Public Function Find(ByVal title As String, Optional ByVal seconds As Integer = 15) As String
         Dim window As String = Nothing
         WaitFor(Function()
-                    window = Xdotool("search", "--onlyvisible", "--name", "").Split(ControlChars.Lf).FirstOrDefault(
-                        Function(w) w <> "" AndAlso Text.RegularExpressions.Regex.IsMatch(Xdotool("getwindowname", w), title))
+                    window = Shown().FirstOrDefault(Function(s) Text.RegularExpressions.Regex.IsMatch(s.Title, title)).Window
                     Return window IsNot Nothing
                 End Function, seconds)
         Return window
     End Function
 
-    ''' <summary>How many shown windows have this title.</summary>
+    ''' <summary>How many shown windows have a title that matches.</summary>
     Public Function Count(ByVal title As String) As Integer
-        Return Xdotool("search", "--onlyvisible", "--name", "").Split(ControlChars.Lf).Count(Function(w) w <> "" AndAlso Xdotool("getwindowname", w) = title)
+        Return Shown().Count(Function(s) Text.RegularExpressions.Regex.IsMatch(s.Title, title))
     End Function
 
     ''' <summary>Puts the window in front, then presses the keys (xdotool's names).</summary>
