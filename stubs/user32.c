@@ -14,6 +14,7 @@
 #define MAX_HOTKEYS 64
 
 static Display *dpy;
+static Atom postMessageAtom;
 static struct { long hwnd; int id, mod, vk; KeyCode code; } hotkeys[MAX_HOTKEYS];
 static int hotkeyCount;
 
@@ -31,7 +32,7 @@ static void *deliver_hotkeys(void *unused)
             XEvent msg = { 0 };
             msg.xclient.type = ClientMessage;
             msg.xclient.window = hotkeys[i].hwnd;
-            msg.xclient.message_type = XInternAtom(dpy, "_SWF_PostMessageAtom", False);
+            msg.xclient.message_type = postMessageAtom;
             msg.xclient.format = 32;
             msg.xclient.data.l[0] = hotkeys[i].hwnd;
             msg.xclient.data.l[1] = 0x312;
@@ -50,6 +51,7 @@ static Display *display(void)
         pthread_t reader;
         XInitThreads();
         dpy = XOpenDisplay(NULL);
+        postMessageAtom = XInternAtom(dpy, "_SWF_PostMessageAtom", False);
         pthread_create(&reader, NULL, deliver_hotkeys, NULL);
     }
     return dpy;
