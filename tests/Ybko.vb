@@ -13,13 +13,10 @@ Public NotInheritable Class Ybko
     Public ReadOnly Program As Process
 
     Public Sub New()
-        Dim n As Integer = 50
-        While File.Exists("/tmp/.X" & n & "-lock")
-            n += 1
-        End While
+        ' Xvfb picks a free display and writes its number once it takes connections.
+        xvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24") With {.RedirectStandardOutput = True})
+        Dim n As Integer = CInt(xvfb.StandardOutput.ReadLine())
         display = ":" & n
-        xvfb = Process.Start("Xvfb", display & " -screen 0 1024x768x24")
-        Assert.True(WaitFor(Function() File.Exists("/tmp/.X11-unix/X" & n)), "Xvfb did not start")
         Dim start As New ProcessStartInfo(Path.Combine(Root, "start.sh"))
         start.Environment("DISPLAY") = display
         start.Environment("BOARD_PORT") = (8400 + n).ToString()
@@ -103,7 +100,8 @@ Public NotInheritable Class Ybko
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Program.HasExited Then Program.Kill(True)
-        xvfb.Kill()
+        ' Ended with SIGTERM, so that it removes its lock file.
+        Process.Start("kill", xvfb.Id.ToString()).WaitForExit()
         xvfb.WaitForExit()
     End Sub
 
