@@ -258,13 +258,21 @@ ACTION_DEFINED:
     ''' <summary>
     ''' This is a separate request from IE's, so the result is the server's current copy rather than
     ''' the page on screen. The body is always decoded as EUC-JP, whatever the response declares.
+    ''' An error status or a failed connection leaves htmlSrc empty, so the caller reports that it
+    ''' found nothing.
     ''' </summary>
     Private Sub HTMLソースを取得(ByVal curURL As String, ByRef htmlSrc As String)
         ' HTMLを取得するHttpWebRequestオブジェクト
         Dim request As System.Net.WebRequest = _
             System.Net.WebRequest.Create(curURL)
         ' サーバーからの応答を受信するためのHttpWebResponseオブジェクト
-        Dim response As System.Net.WebResponse = request.GetResponse()
+        Dim response As System.Net.WebResponse
+        Try
+            response = request.GetResponse()
+        Catch ex As System.Net.WebException
+            htmlSrc = ""
+            Return
+        End Try
 
         '文字コードを指定する
         Dim enc As System.Text.Encoding = _

@@ -56,6 +56,12 @@ Public Class JobTests
         Using ybko As New Ybko()
             ybko.Press(ybko.Ie(), "ctrl+Up")
             Assert.True(Ybko.WaitFor(Function() ybko.Url() = Topic & "&mid=100"), ybko.Url())
+
+            ' With the board server down, the failed fetch is reported and IE stays.
+            Process.Start("pkill", "-P " & ybko.Program.Id & " -f Board.exe").WaitForExit()
+            ybko.Press(ybko.Ie(), "ctrl+Up")
+            Assert.NotNull(ybko.Find("^YahooBbsKeyOp$"))
+            Assert.Equal(Topic & "&mid=100", ybko.Url())
         End Using
     End Sub
 
