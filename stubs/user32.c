@@ -70,8 +70,6 @@ static KeySym keysym_of(int vk)
     case 0x2D: return XK_Insert;
     }
     if (vk >= 0x70 && vk <= 0x7B) return XK_F1 + (vk - 0x70);
-    if (vk >= 'A' && vk <= 'Z') return XK_a + (vk - 'A');
-    if (vk >= '0' && vk <= '9') return XK_0 + (vk - '0');
     return NoSymbol;
 }
 
