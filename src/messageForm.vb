@@ -104,8 +104,8 @@ Private Enum KeyModifiers
     Private lParamEnter2 As IntPtr
     Private idSpace As Integer
     Private lParamSpace As IntPtr
-    Private idG As Integer
-    Private lParamG As IntPtr
+    Private idInsert As Integer
+    Private lParamInsert As IntPtr
     Private idBackspace As Integer
     Private lParamBackspace As IntPtr
     Private idF1 As Integer
@@ -178,7 +178,7 @@ Private Enum KeyModifiers
         End If
 
         If m.Msg = &H312 Then
-            If m.LParam.Equals(lParamG) Then
+            If m.LParam.Equals(lParamInsert) Then
                 action.actionName = "「指定No」"
                 action.actionPattern = ""
                 GoTo ACTION_DEFINED
@@ -544,7 +544,7 @@ ACTION_DEFINED:
         Me.RegisterHotKey(Me.Handle, Keys.Enter, KeyModifiers.Control Or KeyModifiers.Shift, idEnter2, lParamEnter2)
         Me.RegisterHotKey(Me.Handle, Keys.Space, KeyModifiers.Control, idSpace, lParamSpace)
         ' Ctrl+Insert opens the post-number dialog.
-        Me.RegisterHotKey(Me.Handle, Keys.Insert, KeyModifiers.Control, idG, lParamG)
+        Me.RegisterHotKey(Me.Handle, Keys.Insert, KeyModifiers.Control, idInsert, lParamInsert)
         Me.RegisterHotKey(Me.Handle, Keys.Back, KeyModifiers.Control, idBackspace, lParamBackspace)
 
         ' With no modifier, F1 to F3 are taken from every application while this runs.
@@ -566,7 +566,7 @@ ACTION_DEFINED:
         Call UnregisterHotKey(Me.Handle, idEnter)
         Call UnregisterHotKey(Me.Handle, idEnter2)
         Call UnregisterHotKey(Me.Handle, idSpace)
-        Call UnregisterHotKey(Me.Handle, idG)
+        Call UnregisterHotKey(Me.Handle, idInsert)
         Call UnregisterHotKey(Me.Handle, idBackspace)
 
         Call UnregisterHotKey(Me.Handle, idF1)
