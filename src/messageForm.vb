@@ -324,7 +324,7 @@ ACTION_DEFINED:
             ' ".../bbs?.mm=X&board=B&tid=T&sid=S&mid=9" with 42 becomes
             ' ".../bbs?.mm=X&board=B&tid=T&sid=S&action=m&mid=42". Each of the three must follow
             ' an &, so one placed right after ? is not found.
-            Dim netcurl As String = Regex.Replace(currentLocationURL, "&.+$", "")
+            Dim baseURL As String = Regex.Replace(currentLocationURL, "&.+$", "")
             Dim boardMatch As Match = Regex.Match(currentLocationURL, "&board=[^&]+")
             If Not boardMatch.Success Then
                 MsgBox("URL に &board= が存在しません。", MsgBoxStyle.Exclamation)
@@ -343,7 +343,7 @@ ACTION_DEFINED:
                 Return
             End If
 
-            newLocationURL = netcurl + _
+            newLocationURL = baseURL + _
                               boardMatch.ToString + _
                               tidMatch.ToString + _
                               sidMatch.ToString + _
