@@ -303,9 +303,9 @@ ACTION_DEFINED:
         ' ShowDialog runs a nested message loop, so another Ctrl+Insert can arrive while the
         ' dialog is open. Finding it by caption brings the open one forward instead of showing a
         ' second.
-        Dim gh As IntPtr = FindWindow(Nothing, myCaption)
+        Dim openWindow As IntPtr = FindWindow(Nothing, myCaption)
 
-        If gh.Equals(IntPtr.Zero) Then
+        If openWindow.Equals(IntPtr.Zero) Then
 
             Dim result As DialogResult = inputNo.ShowDialog()
             If result <> DialogResult.OK Then
@@ -513,9 +513,9 @@ ACTION_DEFINED:
     Private Sub MsgBox2(ByVal msg As String)
         Dim myCaption As String = "YBKO message"
 
-        Dim gh As IntPtr = FindWindow(Nothing, myCaption)
+        Dim openWindow As IntPtr = FindWindow(Nothing, myCaption)
 
-        If gh.Equals(IntPtr.Zero) Then
+        If openWindow.Equals(IntPtr.Zero) Then
             Beep()
             MsgBoxForm.Text = "YBKO message"
             MsgBoxForm.KeyPreview = True
