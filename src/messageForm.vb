@@ -425,7 +425,7 @@ ACTION_DEFINED:
         End If
 
         ' Acting while IE is loading would search a document that is about to be replaced.
-        If CBool(ie.Busy) Then
+        If ie.Busy Then
             Return
         End If
 
