@@ -517,7 +517,7 @@ ACTION_DEFINED:
 
         If openWindow.Equals(IntPtr.Zero) Then
             Beep()
-            MsgBoxForm.Text = "YBKO message"
+            MsgBoxForm.Text = myCaption
             MsgBoxForm.KeyPreview = True
             MsgBoxForm.Label1.Text = msg
             MsgBoxForm.ShowDialog()
