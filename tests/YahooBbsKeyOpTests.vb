@@ -1,4 +1,4 @@
-Public Class JobTests
+Public Class YahooBbsKeyOpTests
 
     ''' <summary>The topic that start.sh opens the IE stand-in at (message 1).</summary>
     Private Const Topic As String = "http://messages.yahoo.co.jp/bbs?.mm=GN&board=1834578&tid=ybko&sid=1834578"
